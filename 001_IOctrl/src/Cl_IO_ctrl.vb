@@ -146,8 +146,11 @@ Public Class Cl_IO_ctrl
         ' Must be set before DetectType, because ReceiveMessage returns nothing while m_connected
         ' is False.
         m_connected = True
+        ' Disconnect ended the diagnostics thread; a new connection lets it run again.
+        m_end_thread_diags = False
 
         ct = DetectType()
+        m_controller_type = ct
 
         Select Case ct
             Case TypeIoCtrl.legacy
@@ -472,7 +475,7 @@ Public Class Cl_IO_ctrl
                                                    ByVal i_change_type As eInputChange, ByVal handler As InputChangeEvent) As Boolean
 
         Dim nr As Integer
-        If i_bank_nr < 0 Or i_bank_nr >= (IO_ctrl_data.dig_input_bank.Length * 8) Then Return False
+        If i_bank_nr < 0 Or i_bank_nr >= IO_ctrl_data.dig_input_bank.Length Then Return False
         If i_input_nr < 0 Or i_input_nr > 7 Then Return False
         ' Flat event index: bank 1, input 3 gives 11.
         nr = i_bank_nr * 8 + i_input_nr

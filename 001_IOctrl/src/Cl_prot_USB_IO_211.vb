@@ -346,7 +346,7 @@ Public Class Cl_prot_USB_IO_211
             PostCommand("CT" & i_counter_nr.ToString & "NV" & "D")
         ElseIf (io_ctrl_data.counter(i_counter_nr).notify_value_enable = eNotifyValue.value) Then
             PostCommand("CT" & i_counter_nr.ToString & "NV" & FromIntToHexString(io_ctrl_data.counter(i_counter_nr).notify_value, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2))
-            my_wait_handle.AddReplyText("CT" & i_counter_nr.ToString & "NV=" & io_ctrl_data.counter(i_counter_nr).notify_value.ToString)
+            my_wait_handle.AddReplyText("CT" & i_counter_nr.ToString & "NV=" & FromIntToHexString(io_ctrl_data.counter(i_counter_nr).notify_value, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2))
         ElseIf (io_ctrl_data.counter(i_counter_nr).notify_value_enable = eNotifyValue.delta) Then
             PostCommand("CT" & i_counter_nr.ToString & "ND" & FromIntToHexString(io_ctrl_data.counter(i_counter_nr).notify_value, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2))
             my_wait_handle.AddReplyText("CT" & i_counter_nr.ToString & "NV=" & New String("*"c, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2))

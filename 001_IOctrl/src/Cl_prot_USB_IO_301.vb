@@ -326,7 +326,7 @@ Public Class Cl_prot_USB_IO_301
                 PostCommand("CT" & i_counter_nr.ToString() & "NVD")
             Case eNotifyValue.value
                 PostCommand("CT" & i_counter_nr.ToString() & "NV" & FromIntToHexString(io_ctrl_data.counter(i_counter_nr).notify_value, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2I))
-                WaitItem.AddReplyText("CT" & i_counter_nr.ToString() & "NV=" & io_ctrl_data.counter(i_counter_nr).notify_value.ToString())
+                WaitItem.AddReplyText("CT" & i_counter_nr.ToString() & "NV=" & FromIntToHexString(io_ctrl_data.counter(i_counter_nr).notify_value, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2I))
             Case eNotifyValue.delta
                 PostCommand("CT" & i_counter_nr.ToString() & "ND" & FromIntToHexString(io_ctrl_data.counter(i_counter_nr).notify_value, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2I))
                 WaitItem.AddReplyText("CT" & i_counter_nr.ToString() & "NV=" & New String("*"c, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2I))

@@ -433,7 +433,7 @@ Public Class Cl_prot_USB_IO_411 : Inherits cl_base_prot_USB_IO
 
             Case (eNotifyValue.value)
                 PostCommand("CT" & i_counter_nr.ToString & "NV" & FromIntToHexString(io_ctrl_data.counter(i_counter_nr).notify_value, (io_ctrl_data.counter(i_counter_nr).nr_bytes * 2)))
-                iWaitItem.AddReplyText("CT" & i_counter_nr.ToString & "NV=" & io_ctrl_data.counter(i_counter_nr).notify_value.ToString)
+                iWaitItem.AddReplyText("CT" & i_counter_nr.ToString & "NV=" & FromIntToHexString(io_ctrl_data.counter(i_counter_nr).notify_value, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2))
 
             Case (eNotifyValue.delta)
                 'might cause loop

@@ -165,10 +165,10 @@ SEARCH:
       ' waiters.
       If i_reply = "" Then Exit Sub
       Dim i As Integer
-      ' Every item gets the reply, whether occupied or not.
+      ' Only claimed items get the reply: a free item waits for nothing and would match anything.
       For i = 0 To m_wait_item.Length - 1
          SyncLock (m_wait_item(i))
-            m_wait_item(i).MatchWaitString(i_reply)
+            If m_wait_item(i).occupied Then m_wait_item(i).MatchWaitString(i_reply)
          End SyncLock
       Next
    End Sub
@@ -302,6 +302,8 @@ SEARCH:
    Overridable Sub HandleBaseMessage(ByVal i_msg As String)
     
       my_base.AddDiagText(Date.Now.Millisecond.ToString & ": recvd: " & i_msg & vbCrLf, Cl_IO_ctrl.enum_diags_level.low)
+      ' HandleMessage parses events and their time stamps itself, so it gets the message whole.
+      Dim received_msg As String = i_msg
 
       Dim is_event As Boolean = False
       Dim time_stamp(nr_counters - 1) As Integer
@@ -329,30 +331,10 @@ SEARCH:
          my_base.AddDiagText(i_msg.Substring("DIAG=".Length), Cl_IO_ctrl.enum_diags_level.standard)
       ElseIf (i_msg.IndexOf("VER=") = 0) Then
          io_ctrl_data.FwVersionString = i_msg.Substring(4, i_msg.Length - 4)
-      ElseIf (i_msg.IndexOf("RESSRC=") = 0) Then
-         ' Reads the single character at index 8 as a number, and Val gives 0 for a non-digit. The
-         ' message needs at least 9 characters, or Substring throws on the incoming thread.
-         Dim i_source As Integer = CInt(Val(i_msg.Substring(8, 1)))
-         ' When several flags are set, the first one in this order wins.
-         If ((i_source And eRebootSource.PwrOn) <> 0) Then
-            io_ctrl_data.RebootSource = eRebootSource.PwrOn
-         ElseIf ((i_source And eRebootSource.ResetButton) <> 0) Then
-            io_ctrl_data.RebootSource = eRebootSource.ResetButton
-         ElseIf ((i_source And eRebootSource.PowerDip) <> 0) Then
-            io_ctrl_data.RebootSource = eRebootSource.PowerDip
-         ElseIf ((i_source And eRebootSource.WatchDog) <> 0) Then
-            io_ctrl_data.RebootSource = eRebootSource.WatchDog
-         ElseIf ((i_source And eRebootSource.JTAG) <> 0) Then
-            io_ctrl_data.RebootSource = eRebootSource.JTAG
-         ElseIf ((i_source And eRebootSource.User) <> 0) Then
-            io_ctrl_data.RebootSource = eRebootSource.User
-         ElseIf (i_source = eRebootSource.Clr) Then
-            io_ctrl_data.RebootSource = eRebootSource.Clr
-         Else
-            io_ctrl_data.RebootSource = eRebootSource.NoData
-         End If
       Else
-         If (False = HandleMessage(i_msg)) Then
+         ' This includes the reset source (RESSRC=), which the protocol class decodes in its own
+         ' bit layout.
+         If (False = HandleMessage(received_msg)) Then
             my_base.AddDiagText("unknown response: " & i_msg & vbCrLf, Cl_IO_ctrl.enum_diags_level.standard)
          End If
       End If
@@ -598,8 +580,8 @@ Public Class ClIoCtrlData
       Dim event_bit_nr As Integer
       event_bit_nr = 0
       For byte_nr = 0 To dig_input_bank.Length - 1
-         ' dig_input_bank_previous is only read here, never updated.
          change_bits(byte_nr) = dig_input_bank_previous(byte_nr) Xor dig_input_bank(byte_nr)
+         dig_input_bank_previous(byte_nr) = dig_input_bank(byte_nr)
          For bit_nr = 0 To 7
             bit_state = (dig_input_bank(byte_nr) >> (bit_nr And 7)) And &H1
             bit_change = (change_bits(byte_nr) >> (bit_nr And 7)) And &H1

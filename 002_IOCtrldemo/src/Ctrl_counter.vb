@@ -141,11 +141,11 @@ Public Class ctrl_counter
         Set(ByVal value As Integer)
 
             m_counter.notify_value = value
-            ' Setting the compare value from outside turns relative (LESS_OR_EQUAL) mode into
-            ' absolute (MAXIMUM). UpdateGui is not called here, so the checkboxes keep their shown
+            ' Setting the compare value from outside turns relative (delta) mode into
+            ' absolute (value). UpdateGui is not called here, so the checkboxes keep their shown
             ' state.
-            If (m_counter.notify_value_enable = IO_ctrl.eNotifyValue.LESS_OR_EQUAL) Then
-                m_counter.notify_value_enable = IO_ctrl.eNotifyValue.MAXIMUM
+            If (m_counter.notify_value_enable = IO_ctrl.eNotifyValue.delta) Then
+                m_counter.notify_value_enable = IO_ctrl.eNotifyValue.value
             End If
 
             tb_notify_value.Text = m_counter.notify_value.ToString
@@ -238,16 +238,16 @@ Public Class ctrl_counter
         ' Setting Checked from code does not raise the Click handlers below, so this refresh
         ' raises no events.
         Select Case m_counter.notify_value_enable
-            Case IO_ctrl.eNotifyValue.NONE
+            Case IO_ctrl.eNotifyValue.off
                 Me.SetControlEnable(False)
                 cb_notify_value_enabled.Checked = False
 
-            Case IO_ctrl.eNotifyValue.MAXIMUM
+            Case IO_ctrl.eNotifyValue.value
                 Me.SetControlEnable(True)
                 cb_notify_value_enabled.Checked = True
                 cb_value_is_delta.Checked = False
 
-            Case IO_ctrl.eNotifyValue.LESS_OR_EQUAL
+            Case IO_ctrl.eNotifyValue.delta
                 Me.SetControlEnable(True)
                 cb_notify_value_enabled.Checked = True
                 cb_value_is_delta.Checked = True
@@ -266,13 +266,13 @@ Public Class ctrl_counter
         ' Only disabling notifies listeners at once. Enabling takes effect on the next update
         ' click or Enter in the value box.
         If (cb_notify_value_enabled.Checked = False) Then
-            m_counter.notify_value_enable = IO_ctrl.eNotifyValue.NONE
+            m_counter.notify_value_enable = IO_ctrl.eNotifyValue.off
             RaiseEvent AssertCounterCompareSettings(Me, notify_value_enable, notify_value)
         Else
             If (cb_value_is_delta.Checked = False) Then
-                m_counter.notify_value_enable = IO_ctrl.eNotifyValue.MAXIMUM
+                m_counter.notify_value_enable = IO_ctrl.eNotifyValue.value
             Else
-                m_counter.notify_value_enable = IO_ctrl.eNotifyValue.LESS_OR_EQUAL
+                m_counter.notify_value_enable = IO_ctrl.eNotifyValue.delta
             End If
         End If
         UpdateGui()
@@ -296,12 +296,12 @@ Public Class ctrl_counter
 
         ' This changes the mode locally only: no event is raised and UpdateGui is not called.
         If (cb_notify_value_enabled.Checked = False) Then
-            m_counter.notify_value_enable = IO_ctrl.eNotifyValue.NONE
+            m_counter.notify_value_enable = IO_ctrl.eNotifyValue.off
         Else
             If (cb_value_is_delta.Checked = False) Then
-                m_counter.notify_value_enable = IO_ctrl.eNotifyValue.MAXIMUM
+                m_counter.notify_value_enable = IO_ctrl.eNotifyValue.value
             Else
-                m_counter.notify_value_enable = IO_ctrl.eNotifyValue.LESS_OR_EQUAL
+                m_counter.notify_value_enable = IO_ctrl.eNotifyValue.delta
             End If
         End If
     End Sub

@@ -576,7 +576,7 @@ Partial Public Class main_form
         Me.Ctrl_counter1.Name = "Ctrl_counter1"
         Me.Ctrl_counter1.notify_dig_inputs = 0
         Me.Ctrl_counter1.notify_value = 0
-        Me.Ctrl_counter1.notify_value_enable = IO_ctrl.eNotifyValue.disable
+        Me.Ctrl_counter1.notify_value_enable = IO_ctrl.eNotifyValue.off
         Me.Ctrl_counter1.pulse_nr = -1
         Me.Ctrl_counter1.Size = New System.Drawing.Size(340, 120)
         Me.Ctrl_counter1.TabIndex = 20
@@ -588,7 +588,7 @@ Partial Public Class main_form
         Me.Ctrl_counter0.Name = "Ctrl_counter0"
         Me.Ctrl_counter0.notify_dig_inputs = 0
         Me.Ctrl_counter0.notify_value = 0
-        Me.Ctrl_counter0.notify_value_enable = IO_ctrl.eNotifyValue.disable
+        Me.Ctrl_counter0.notify_value_enable = IO_ctrl.eNotifyValue.off
         Me.Ctrl_counter0.pulse_nr = -1
         Me.Ctrl_counter0.Size = New System.Drawing.Size(340, 120)
         Me.Ctrl_counter0.TabIndex = 19

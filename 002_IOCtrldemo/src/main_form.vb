@@ -131,7 +131,7 @@ Partial Public Class main_form
         cb_select_edge.Items.Add("to off")
         cb_select_edge.Items.Add("any change")
 
-        Controller.diags_level = Cl_IO_ctrl.enum_diags_level.compact
+        Controller.diags_level = Cl_IO_ctrl.enum_diags_level.high
 
         ' Detection must run first so that the combo holds a name to connect to.
         DetectConnectedDevices()
@@ -210,9 +210,10 @@ Partial Public Class main_form
         End If
     End Sub
     ''' <summary>
-    ''' Runs on every click of the combo, reconnecting to the text shown at that moment.
+    ''' Runs when the user picks a controller in the list and connects to it. Setting SelectedIndex
+    ''' from code, as at start and on rescan, does not run it.
     ''' </summary>
-    Private Sub cmb_controller_selection_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmb_controller_selection.Click
+    Private Sub cmb_controller_selection_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmb_controller_selection.SelectionChangeCommitted
         ConnectToSelectedDevice()
     End Sub
     ''' <summary>
@@ -394,11 +395,11 @@ Partial Public Class main_form
         Dim select_edge As eInputChange
         Select Case cb_select_edge.Text
             Case "to on"
-                select_edge = eInputChange.to_1_rising_edge
+                select_edge = eInputChange.to_on
             Case "to off"
-                select_edge = eInputChange.to_0_falling_edge
+                select_edge = eInputChange.to_off
             Case "any change"
-                select_edge = eInputChange.on_any_change
+                select_edge = eInputChange.any_change
         End Select
 
         ' A zero result returns early and leaves the previous event and event_enabled_dig_input
@@ -410,7 +411,7 @@ Partial Public Class main_form
         'if previous event was present, disable it 
         If Me.event_enabled_dig_input <> -1 Then
             Controller.SetNotifyDigInput(0, event_enabled_dig_input, 0, True)
-            Controller.SetHandlerDigInputNotifyChange(0, event_enabled_dig_input, eInputChange.on_any_change, Nothing)
+            Controller.SetHandlerDigInputNotifyChange(0, event_enabled_dig_input, eInputChange.any_change, Nothing)
         End If
 
         'remember this as the present dig input to monitor
@@ -449,8 +450,8 @@ Partial Public Class main_form
         Dim counter_nr As Integer
         Dim event_enabled As Integer
 
-        ' Any notify mode other than disable counts as enabled for the GUI.
-        If i_notify = eNotifyValue.disable Then
+        ' Any notify mode other than off counts as enabled for the GUI.
+        If i_notify = eNotifyValue.off Then
             event_enabled = 0
         Else
             event_enabled = 1
