@@ -60,6 +60,15 @@ Public Class DemoTests
         Return DirectCast(i_parent.Controls.Find(i_name, True)(0), T)
     End Function
 
+    ''' <summary>
+    ''' Ticks "enabled" of counter 0's compare, enters the value and clicks update.
+    ''' </summary>
+    Private Sub EnableCounter0Compare(ByVal i_form As main_form, ByVal i_value As String)
+        UserClick(i_form.Ctrl_counter0.cb_notify_value_enabled)
+        Find(Of TextBox)(i_form.Ctrl_counter0, "tb_notify_value").Text = i_value
+        Find(Of Button)(i_form.Ctrl_counter0, "btn_update_notify_value").PerformClick()
+    End Sub
+
     <Fact>
     Public Sub StartConnectsToTheFirstBoardAndShowsIt()
         Dim form As main_form = StartDemo(&H5)
@@ -160,9 +169,7 @@ Public Class DemoTests
         Dim form As main_form = StartDemo()
         Dim value_box As TextBox = Find(Of TextBox)(form.Ctrl_counter0, "tb_notify_value")
         Try
-            UserClick(form.Ctrl_counter0.cb_notify_value_enabled)
-            value_box.Text = "2"
-            Find(Of Button)(form.Ctrl_counter0, "btn_update_notify_value").PerformClick()
+            EnableCounter0Compare(form, "2")
             Assert.True(form.tb_cnt0_notify_time.Enabled)
             ToggleOutput(form, 6)
             Assert.Equal("", form.tb_cnt0_notify_time.Text)
@@ -209,9 +216,7 @@ Public Class DemoTests
             form.Ctrl_pulse0.tb_output.Text = "5"
             form.Ctrl_pulse0.tb_pulse_duration.Text = "500"
             form.Ctrl_pulse0.btn_set.PerformClick()
-            UserClick(form.Ctrl_counter0.cb_notify_value_enabled)
-            Find(Of TextBox)(form.Ctrl_counter0, "tb_notify_value").Text = "1"
-            Find(Of Button)(form.Ctrl_counter0, "btn_update_notify_value").PerformClick()
+            EnableCounter0Compare(form, "1")
             Assert.Equal("fire pulse 0", form.Ctrl_counter0.cb_fire_pulse.Text)
             UserClick(form.Ctrl_counter0.cb_fire_pulse)
             UserClick(OutputLed(form, 6))
