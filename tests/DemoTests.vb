@@ -171,6 +171,7 @@ Public Class DemoTests
         Try
             EnableCounter0Compare(form, "2")
             Assert.True(form.tb_cnt0_notify_time.Enabled)
+            Assert.Equal("2", form.tb_ct0_notify_value.Text)
             ToggleOutput(form, 6)
             Assert.Equal("", form.tb_cnt0_notify_time.Text)
             ToggleOutput(form, 6)
@@ -182,9 +183,13 @@ Public Class DemoTests
             value_box.Text = "1"
             GetType(Control).GetMethod("OnKeyPress", NonPublic).Invoke(value_box, New Object() {New KeyPressEventArgs(ChrW(Keys.Enter))})
             Assert.Equal("", form.tb_cnt0_notify_time.Text)
+            Assert.Equal("3", form.tb_ct0_notify_value.Text)
             ToggleOutput(form, 6)
             ToggleOutput(form, 6)
             Assert.True(WaitUntil(Function() form.tb_cnt0_notify_time.Text <> ""))
+
+            UserClick(form.Ctrl_counter0.cb_notify_value_enabled)
+            Assert.Equal("", form.tb_ct0_notify_value.Text)
         Finally
             CloseDemo(form)
         End Try

@@ -462,6 +462,9 @@ Partial Public Class main_form
 
         Controller.SetCounterNotifyValue(counter_nr, i_notify, i_compare_value, True)
         CounterEventEnableGui(counter_nr, event_enabled)
+        ' Shows the compare value the board confirmed; a relative value is shown as the absolute one.
+        If event_enabled = 1 And counter_nr = 0 Then tb_ct0_notify_value.Text = Controller.GetCounterNotifyValue(0).ToString
+        If event_enabled = 1 And counter_nr = 1 Then tb_ct1_notify_value.Text = Controller.GetCounterNotifyValue(1).ToString
     End Sub
 
     Private Sub Ctrl_counter_ResetTimer(ByVal i_sender As Object) Handles Ctrl_counter1.ResetTimer, Ctrl_counter0.ResetTimer
