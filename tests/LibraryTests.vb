@@ -43,6 +43,9 @@ Public Class LibraryTests
         controller.Disconnect()
         Assert.False(controller.connected)
         Assert.Equal(0, controller.GetDigOutputBank(0, True))
+        Dim poll As Task(Of Boolean) = Task.Run(Function() controller.RetreiveAllData(False))
+        Assert.True(poll.Wait(5000))
+        Assert.False(poll.Result)
         Try
             Assert.True(controller.Connect(BOARD_411))
             controller.SetDigOutputBank(0, &H81, True)
@@ -123,6 +126,25 @@ Public Class LibraryTests
         Finally
             controller.Disconnect()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub EveryModelDecodesTheResetSourceBitsInHex()
+        Dim controller As New Cl_IO_ctrl
+        For Each model As Type In {GetType(Cl_prot_USB_IO_211), GetType(Cl_prot_USB_IO_301), GetType(Cl_prot_USB_IO_411)}
+            Dim data As New ClIoCtrlData
+            Dim protocol As cl_base_prot_USB_IO = DirectCast(Activator.CreateInstance(model, controller, data), cl_base_prot_USB_IO)
+            Try
+                protocol.HandleBaseMessage("RESSRC=2")
+                Assert.Equal(eRebootSource.ResetButton, data.RebootSource)
+                protocol.HandleBaseMessage("RESSRC=10")
+                Assert.Equal(eRebootSource.JTAG, data.RebootSource)
+                protocol.HandleBaseMessage("RESSRC=CLR")
+                Assert.Equal(eRebootSource.Clr, data.RebootSource)
+            Finally
+                protocol.Close()
+            End Try
+        Next
     End Sub
 
     <Fact>
@@ -280,6 +302,12 @@ Public Class LibraryTests
         Finally
             controller.Disconnect()
         End Try
+
+        ' A reply shorter than the expected text is not it.
+        Dim item As New cl_base_prot_USB_IO.ClWaitItem
+        item.AddReplyText("VER=*****")
+        Assert.False(item.MatchWaitString("!DI=08"))
+        Assert.True(item.MatchWaitString("VER=1.1.2"))
     End Sub
 
     <Fact>
@@ -359,9 +387,13 @@ Public Class LibraryTests
             port.BaudRate = 115200
             port.ReadTimeout = 500
 
-            port.Write("VER" & vbCr)
+            Assert.Equal(4, port.Write("VER" & vbCr))
             Assert.Equal(11, port.Read(11, data))
             Assert.Equal("VER=1.1.2" & vbCrLf, Encoding.ASCII.GetString(data, 0, 11))
+            ' A byte above 127 reaches the board as it is; the board answers "?CMD:" and it.
+            Assert.Equal(2, port.Write(New Byte() {&HB0, 13}))
+            Assert.Equal(8, port.Read(8, data))
+            Assert.Equal(&HB0, data(5))
 
             port.WorkingMode = FTDI_direct.Mode.Overlapped
             port.Write("DOA3C" & vbCr)

@@ -115,12 +115,13 @@ Public Class Cl_IO_ctrl
         Dim ftStatus As FT_STATUS
         ' A second call while connected returns False without touching the open handle.
         If m_connected = True Then Return False
-        ' Paired with timeEndPeriod(1) in Disconnect.
+        ' Paired with timeEndPeriod(1) in Disconnect, or where Connect fails.
         timeBeginPeriod(1)
 
         Dim ct As TypeIoCtrl
         Dim b() As Byte = System.Text.Encoding.ASCII.GetBytes(i_usb_id)
         ftStatus = FT_OpenEx(b, FT_OPEN_BY_SERIAL_NUMBER, m_comm_handle)
+        Dim opened As Boolean = (ftStatus = D2XX_mod.FT_STATUS.FT_OK)
         If ftStatus = D2XX_mod.FT_STATUS.FT_OK Then
 
         End If
@@ -141,7 +142,12 @@ Public Class Cl_IO_ctrl
         If ftStatus = D2XX_mod.FT_STATUS.FT_OK Then ftStatus = D2XX_mod.FT_SetChars(m_comm_handle, 13, 1, 13, 1)
         If ftStatus = D2XX_mod.FT_STATUS.FT_OK Then ftStatus = D2XX_mod.FT_SetBaudRate(m_comm_handle, 115200)
         If ftStatus = D2XX_mod.FT_STATUS.FT_OK Then ftStatus = D2XX_mod.FT_SetDataCharacteristics(m_comm_handle, D2XX_mod.FT_BITS.FT_BITS_8, D2XX_mod.FT_STOP.FT_STOP_BITS_1, D2XX_mod.FT_PARITY.FT_PARITY_NONE)
-        If ftStatus <> D2XX_mod.FT_STATUS.FT_OK Then Throw New System.ApplicationException("FT_D2xx driver open: error:" & ftStatus.ToString)
+        If ftStatus <> D2XX_mod.FT_STATUS.FT_OK Then
+            ' A device that opened but could not be set up is closed again, so it stays free.
+            If opened Then D2XX_mod.FT_Close(m_comm_handle)
+            timeEndPeriod(1)
+            Throw New System.ApplicationException("FT_D2xx driver open: error:" & ftStatus.ToString)
+        End If
 
         ' Must be set before DetectType, because ReceiveMessage returns nothing while m_connected
         ' is False.
@@ -165,6 +171,7 @@ Public Class Cl_IO_ctrl
             ' throwing.
             Case TypeIoCtrl.unknown, TypeIoCtrl.none
                 D2XX_mod.FT_Close(m_comm_handle)
+                timeEndPeriod(1)
                 m_connected = False
                 m_comm_handle = 0
                 Return False
@@ -218,6 +225,8 @@ Public Class Cl_IO_ctrl
     Public HandleClearDiagsText As DlHandleClearDiagsText
     Private m_diags_busy As Boolean = False
     Private m_diags_text_buffer As String
+    ' The buffer string is replaced on every change, so both sides lock this object instead.
+    Private m_diags_lock As New Object
     Private thread_diags As Thread
     Private m_thread_diags_running As Boolean = False
     Private m_end_thread_diags As Boolean = False
@@ -241,7 +250,7 @@ Public Class Cl_IO_ctrl
         ' Text is dropped while the buffer is still Nothing, that is before the first
         ' ClearDiagsText.
         If m_diags_text_buffer Is Nothing Then Exit Sub
-        SyncLock m_diags_text_buffer
+        SyncLock m_diags_lock
             ' Lower enum values are more important. With the default standard (1), high (0) and
             ' standard text is kept and low (2) text is dropped.
             If m_diags_level < i_diags_level Then Exit Sub
@@ -263,7 +272,7 @@ Public Class Cl_IO_ctrl
         Do While m_end_thread_diags = False
             Thread.Sleep(10)
             Dim ln As Integer
-            SyncLock m_diags_text_buffer
+            SyncLock m_diags_lock
                 ln = m_diags_text_buffer.Length
                 If ln > 0 Then
                     HandleAddDiagsText.Invoke(m_diags_text_buffer.Substring(0, ln))
@@ -405,6 +414,7 @@ Public Class Cl_IO_ctrl
 
 #Region "Generic commands"
     Function RetreiveAllData(ByVal i_also_settings As Boolean) As Boolean
+        If m_connected = False Then Return False
         Return (m_protocol.SendCommand_RetreiveAllData(i_also_settings) <> 0)
     End Function
 

@@ -83,9 +83,10 @@ Public Class Cl_prot_USB_IO_211
         ElseIf (i_msg.IndexOf("VER=") = 0) Then
             io_ctrl_data.FwVersionString = i_msg.Substring(4, i_msg.Length - 4)
         ElseIf (i_msg.IndexOf("RESSRC=") = 0) Then
-            ' Only the character at index 8, one past the '=', is read, and Val takes it as a
-            ' decimal digit; a non-digit gives 0 and so Clr.
-            Dim iData As Integer = Val(i_msg.Substring(8, 1))
+            ' The digits after the '=' are the reset source bits in hex; text that is not hex,
+            ' such as the CLR reply, gives 0 and so Clr.
+            Dim iData As Integer
+            Integer.TryParse(i_msg.Substring("RESSRC=".Length), Globalization.NumberStyles.HexNumber, Nothing, iData)
             ' The lowest set bit wins: for 5 (bits 1 and 4) the result is PwrOn.
             If iData And 1 Then
                 io_ctrl_data.RebootSource = eRebootSource.PwrOn

@@ -71,10 +71,9 @@ Public Class Cl_prot_USB_IO_301
         ElseIf i_msg.IndexOf("VER=") = 0 Then
             io_ctrl_data.FwVersionString = i_msg.Substring(Len("VER="))
         ElseIf i_msg.IndexOf("RESSRC=") = 0 Then
-            ' Reads the one character at index 8 with Val. A reply shorter than 9 characters
-            ' makes Substring throw. When several bits are set, the lowest bit wins: 3 gives
-            ' PwrOn.
-            IntVal = CInt(Val(i_msg.Substring(8I, 1I)))
+            ' Reads the digits after the '=' as hex bits; text that is not hex, such as the CLR
+            ' reply, gives 0. When several bits are set, the lowest bit wins: 3 gives PwrOn.
+            Integer.TryParse(i_msg.Substring("RESSRC=".Length), Globalization.NumberStyles.HexNumber, Nothing, IntVal)
             If (IntVal And &H1) <> 0 Then
                 io_ctrl_data.RebootSource = eRebootSource.PwrOn
             ElseIf (IntVal And &H2) <> 0 Then

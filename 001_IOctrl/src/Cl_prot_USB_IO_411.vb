@@ -98,10 +98,9 @@ Public Class Cl_prot_USB_IO_411 : Inherits cl_base_prot_USB_IO
 
         ElseIf (i_msg.IndexOf("RESSRC=") = 0) Then
 
-            ' Reads the single character after "RESSRC=" plus one more character, so the
-            ' message must be at least 9 characters long or Substring throws. A non-digit
-            ' gives Val = 0, which maps to Clr.
-            obtained_reset_state = Val(i_msg.Substring(7 + 1, 1))
+            ' Reads the digits after "RESSRC=" as hex bits. Text that is not hex, such as the
+            ' CLR reply, gives 0, which maps to Clr.
+            Integer.TryParse(i_msg.Substring("RESSRC=".Length), Globalization.NumberStyles.HexNumber, Nothing, obtained_reset_state)
             ' Bits are tested from bit 0 upward, so the lowest set bit decides. For example 6
             ' (bits 1 and 2) gives ResetButton.
             If (obtained_reset_state And (2 ^ 0)) Then

@@ -498,10 +498,10 @@ Public Class FTDI_direct
                         num_compatible_devices += 1
                     End If
                 End If
+                ' Each device is closed after the query so that Open can open it by serial number
+                ' later.
+                Dim st As FT_STATUS = FT_Close(ftHandleTemp)
             End If
-            ' Each device is closed after the query so that Open can open it by serial number
-            ' later.
-            Dim st As FT_STATUS = FT_Close(ftHandleTemp)
         Next i
         Return (num_compatible_devices)
     End Function
@@ -634,7 +634,7 @@ Public Class FTDI_direct
     Public Overloads Function Write(ByVal o_data As String) As Integer
         ' Characters outside ASCII are sent as '?'.
         Dim enc As ASCIIEncoding = New ASCIIEncoding
-        Write(enc.GetBytes(o_data))
+        Return Write(enc.GetBytes(o_data))
     End Function
 
     ' Hàm gửi dữ liệu
@@ -642,25 +642,30 @@ Public Class FTDI_direct
         Dim ft_status As FT_STATUS
         Dim bytesWritten As Integer
 
-        Dim enc As ASCIIEncoding = New ASCIIEncoding
-        ' The FT_Write call used here takes a string, so the bytes are turned back into ASCII
-        ' text. Bytes above 127 become '?'.
+        ' The FT_Write call used here takes a string, so each byte becomes the character of the
+        ' same code (Latin-1), which the driver sends as that byte again.
+        Dim enc As Encoding = Encoding.GetEncoding("iso-8859-1")
         Dim str2Send As String = enc.GetString(Buffer)
         Dim count As Integer
+        Dim sent As Integer = 0
 
         ' Returns 0 without sending anything when no device is open.
         If (ft_handle = -1) Then Return 0
         If (meMode = Mode.Overlapped) Then
             ft_status = FT_Write(ft_handle, str2Send, str2Send.Length, bytesWritten)
+            sent = bytesWritten
         Else
             ' Attempts are counted, not timed, and follow each other with no delay between them.
             For count = 0 To Me.miWriteTimeout
                 ft_status = FT_Write(ft_handle, str2Send, str2Send.Length, bytesWritten)
-                If bytesWritten >= Buffer.Length Then Exit For
+                sent += bytesWritten
+                If sent >= Buffer.Length Then Exit For
                 ' Only the part the driver has not yet accepted is sent on the next attempt.
                 str2Send = str2Send.Substring(bytesWritten)
             Next
         End If
+        ' The number of bytes the driver accepted.
+        Return sent
     End Function
 
 #End Region

@@ -53,8 +53,9 @@ Public MustInherit Class cl_base_prot_USB_IO
             ' expected text of this item.
             For i = 0 To wait_text.Count - 1
                wait_text_item = wait_text.Item(i)
-               match = True
-               If (i_reply.Length >= wait_text_item.Length) Then
+               ' A reply shorter than the expected text does not match it.
+               match = (i_reply.Length >= wait_text_item.Length)
+               If (match) Then
                   For k = 0 To wait_text_item.Length - 1
                      If (wait_text_item.Substring(k, 1) <> i_reply.Substring(k, 1)) Then
                         ' "~" ends the comparison as a match, so the rest of the reply is ignored.
@@ -368,9 +369,9 @@ SEARCH:
                substring = io_msg.Substring(last_found, substring_length)
                If (0 = substring.IndexOf("CT")) Then
                   substring_nr = CInt(substring.Substring(2, 1))
-                  o_time_stamp_found(i) = True
-                  ' The number of hex digits is twice the counter's nr_bytes. The stamp is stored
-                  ' at the counter's own index, not at the field position.
+                  o_time_stamp_found(substring_nr) = True
+                  ' The number of hex digits is twice the counter's nr_bytes. The stamp and its flag
+                  ' are stored at the counter's own index, not at the field position.
                   DecodeHexDataToInt(substring.Substring(4), o_time_stamp(substring_nr), io_ctrl_data.counter(substring_nr).nr_bytes * 2)
                   io_ctrl_data.counter(substring_nr).value = o_time_stamp(substring_nr) 're-sync the value send with time_stamp
                End If

@@ -132,6 +132,7 @@ Public Module D2XX_mod
         Return FT_STATUS.FT_OK
     End Function
 
+    ' Each character of lpszBuffer is one byte on the wire.
     Public Function FT_Write(ByVal lngHandle As Integer, ByVal lpszBuffer As String, ByVal lngBufferSize As Integer, ByRef lngBytesWritten As Integer) As FT_STATUS
         Dim dev As SimDevice = Device(lngHandle)
         lngBytesWritten = 0

@@ -37,11 +37,11 @@ Public Class SimDevice
     End Sub
 
     ''' <summary>
-    ''' Queues one reply or event for the host, ended by CR LF.
+    ''' Queues one reply or event for the host, ended by CR LF, one byte per character.
     ''' </summary>
     Protected Sub Send(ByVal i_line As String)
         SyncLock m_to_host
-            For Each b As Byte In Encoding.ASCII.GetBytes(i_line & vbCrLf)
+            For Each b As Byte In Encoding.GetEncoding("iso-8859-1").GetBytes(i_line & vbCrLf)
                 m_to_host.Enqueue(b)
             Next
         End SyncLock
