@@ -56,6 +56,20 @@ Public Class DemoTests
         Assert.True(WaitUntil(Function() IsOn(OutputLed(i_form, i_nr)) <> was_on AndAlso IsOn(InputLed(i_form, i_nr)) <> was_on))
     End Sub
 
+    ''' <summary>
+    ''' Records the thread of each change of i_control's colour i_property ("ForeColor" or
+    ''' "BackColor").
+    ''' </summary>
+    Private Function ThreadsThatChange(ByVal i_control As Control, ByVal i_property As String) As List(Of Integer)
+        Dim threads As New List(Of Integer)
+        GetType(Control).GetEvent(i_property & "Changed").AddEventHandler(i_control, New EventHandler(Sub()
+                                                                                                          SyncLock threads
+                                                                                                              threads.Add(Thread.CurrentThread.ManagedThreadId)
+                                                                                                          End SyncLock
+                                                                                                      End Sub))
+        Return threads
+    End Function
+
     Private Function Find(Of T As Control)(ByVal i_parent As Control, ByVal i_name As String) As T
         Return DirectCast(i_parent.Controls.Find(i_name, True)(0), T)
     End Function
@@ -136,11 +150,14 @@ Public Class DemoTests
     <Fact>
     Public Sub ClickingAnOutputLedTogglesTheOutput()
         Dim form As main_form = StartDemo()
+        Dim led_threads As List(Of Integer) = ThreadsThatChange(InputLed(form, 3), "ForeColor")
         Try
             ToggleOutput(form, 3)
             Assert.True(IsOn(InputLed(form, 3)))
             ToggleOutput(form, 3)
             Assert.False(IsOn(InputLed(form, 3)))
+            ' The refresh thread has the form's own thread change the LEDs.
+            Assert.Equal({Thread.CurrentThread.ManagedThreadId}, led_threads.Distinct())
         Finally
             CloseDemo(form)
         End Try
@@ -168,6 +185,7 @@ Public Class DemoTests
     Public Sub CounterCompareShowsWhenTheValueIsReached()
         Dim form As main_form = StartDemo()
         Dim value_box As TextBox = Find(Of TextBox)(form.Ctrl_counter0, "tb_notify_value")
+        Dim event_threads As List(Of Integer) = ThreadsThatChange(form.tb_cnt0_notify_time, "BackColor")
         Try
             EnableCounter0Compare(form, "2")
             Assert.True(form.tb_cnt0_notify_time.Enabled)
@@ -187,6 +205,12 @@ Public Class DemoTests
             ToggleOutput(form, 6)
             ToggleOutput(form, 6)
             Assert.True(WaitUntil(Function() form.tb_cnt0_notify_time.Text <> ""))
+            Assert.Equal({Thread.CurrentThread.ManagedThreadId}, event_threads.Distinct())
+
+            ' a value beyond Integer is not sent
+            value_box.Text = "99999999999"
+            Find(Of Button)(form.Ctrl_counter0, "btn_update_notify_value").PerformClick()
+            Assert.Equal("3", form.tb_ct0_notify_value.Text)
 
             UserClick(form.Ctrl_counter0.cb_notify_value_enabled)
             Assert.Equal("", form.tb_ct0_notify_value.Text)
@@ -252,6 +276,13 @@ Public Class DemoTests
             pulse.Button1.PerformClick()
             Assert.True(WaitUntil(Function() Not IsOn(InputLed(form, 4))))
             Assert.True(WaitUntil(Function() IsOn(InputLed(form, 4))))
+
+            ' an empty delay is rejected, and the pulse keeps its settings
+            pulse.tb_pulse_delay.Text = ""
+            pulse.btn_set.PerformClick()
+            pulse.Button1.PerformClick()
+            Assert.True(WaitUntil(Function() Not IsOn(InputLed(form, 4))))
+            Assert.True(WaitUntil(Function() IsOn(InputLed(form, 4))))
         Finally
             CloseDemo(form)
         End Try
@@ -260,7 +291,10 @@ Public Class DemoTests
     <Fact>
     Public Sub CatchesTheChosenEdgeOfAnInput()
         Dim form As main_form = StartDemo()
+        Dim event_threads As List(Of Integer) = ThreadsThatChange(form.tb_event_dig_in_time, "BackColor")
         Try
+            ' no input chosen yet: nothing is set
+            form.btn_set_event_dig_inputs.PerformClick()
             form.cb_event_select_input.SelectedIndex = 3
             form.cb_select_edge.SelectedIndex = 0
             form.btn_set_event_dig_inputs.PerformClick()
@@ -274,6 +308,14 @@ Public Class DemoTests
             Assert.Equal("", form.tb_event_dig_in_time.Text)
             ToggleOutput(form, 3)
             Assert.True(WaitUntil(Function() form.tb_event_dig_in_time.Text <> ""))
+
+            ' the same input again, for the other edge
+            form.cb_select_edge.SelectedIndex = 1
+            form.btn_set_event_dig_inputs.PerformClick()
+            form.tb_event_dig_in_time.Text = ""
+            ToggleOutput(form, 3)
+            Assert.True(WaitUntil(Function() form.tb_event_dig_in_time.Text <> ""))
+            Assert.Equal({Thread.CurrentThread.ManagedThreadId}, event_threads.Distinct())
         Finally
             CloseDemo(form)
         End Try

@@ -193,8 +193,12 @@ Public Class ctrl_counter
     ''' <remarks></remarks>
     Private Sub btn_set_notify_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_update_notify_value.Click
         ' Val takes the leading number and CInt rounds it, for example "12abc" -> 12, "" -> 0 and
-        ' "2.5" -> 2. A value outside the Integer range throws OverflowException.
-        m_counter.notify_value = CInt(Val(tb_notify_value.Text))
+        ' "2.5" -> 2. A value outside the Integer range is rejected: nothing is sent.
+        Try
+            m_counter.notify_value = CInt(Val(tb_notify_value.Text))
+        Catch ex As OverflowException
+            Exit Sub
+        End Try
         RaiseEvent AssertCounterCompareSettings(Me, notify_value_enable, notify_value)
     End Sub
 
@@ -207,8 +211,13 @@ Public Class ctrl_counter
     Private Sub tb_notify_value_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles tb_notify_value.KeyPress
 
         ' KeyPress runs before the typed key reaches the box, so this parses the text as it was
-        ' before this key. Enter adds nothing, so on Enter it is the full entry.
-        m_counter.notify_value = CInt(Val(tb_notify_value.Text))
+        ' before this key. Enter adds nothing, so on Enter it is the full entry. A value outside
+        ' the Integer range is rejected.
+        Try
+            m_counter.notify_value = CInt(Val(tb_notify_value.Text))
+        Catch ex As OverflowException
+            Exit Sub
+        End Try
 
         If (e.KeyChar = ChrW(Keys.Enter)) Then
             RaiseEvent AssertCounterCompareSettings(Me, notify_value_enable, notify_value)

@@ -33,8 +33,15 @@ Partial Public Class cl_virtual_led
         ' (1,1).
         e.Graphics.FillEllipse(myBrush, New Rectangle(1, 1, CInt(W - 2), CInt(H - 2)))
         e.Graphics.DrawString(Me.Text, Font, fontBrush, 2, 5)
+        myBrush.Dispose()
+        fontBrush.Dispose()
     End Sub
     Public Sub SetOnState(ByVal state As Boolean)
+        ' From another thread the change is handed on to the LED's own thread.
+        If Me.InvokeRequired Then
+            Me.BeginInvoke(New Action(Of Boolean)(AddressOf SetOnState), state)
+            Exit Sub
+        End If
         If state Then
             ' OnPaint fills with ForeColor, so the lamp state is kept only in ForeColor.
             Me.ForeColor = on_color

@@ -18,7 +18,7 @@ Partial Public Class ctrl_pulse
     Property number() As Integer
         Get
             ' CInt throws on empty or non-numeric text, and the same holds for the delay, length
-            ' and output_nr getters, so a bad entry stops btn_set from raising SettingsApplied.
+            ' and output_nr getters; btn_set then does not raise SettingsApplied.
             Return CInt(tb_pulse_nr.Text)
         End Get
         Set(ByVal Value As Integer)
@@ -90,8 +90,13 @@ Partial Public Class ctrl_pulse
 
     Private Sub btn_set_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_set.Click
         ' Active-low travels as 1 or 0 in the i_is_falling_edge slot, and the bank comes from
-        ' m_output_bank rather than from any field on the panel.
-        RaiseEvent SettingsApplied(number, output_bank, output_nr, is_active_low, delay, length)
+        ' m_output_bank rather than from any field on the panel. A box without a number is
+        ' rejected: the settings are not applied.
+        Try
+            RaiseEvent SettingsApplied(number, output_bank, output_nr, is_active_low, delay, length)
+        Catch ex As InvalidCastException
+        Catch ex As OverflowException
+        End Try
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click

@@ -322,8 +322,9 @@ Partial Public Class main_form
         Dim comm_ok As Boolean = True
 
         ' Batches the layout work of the many LED changes; it must stay paired with ResumeLayout
-        ' below.
-        Me.SuspendLayout()
+        ' below. Both run on the form's own thread, in turn with the LED changes, which the LEDs
+        ' hand on to that thread too.
+        Me.BeginInvoke(New MethodInvoker(AddressOf Me.SuspendLayout))
         ' All reads in this pass follow this single data fetch.
         Controller.RetreiveAllData(False)
 
@@ -379,7 +380,7 @@ Partial Public Class main_form
             led_comms.SetOnState(False)
             led_sys_ok.SetOnState(False)
         End If
-        Me.ResumeLayout()
+        Me.BeginInvoke(New MethodInvoker(AddressOf Me.ResumeLayout))
 
     End Sub
 
@@ -390,8 +391,10 @@ Partial Public Class main_form
     End Sub
 
     Private Sub btn_set_event_dig_inputs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_set_event_dig_inputs.Click
-        ' An empty or non-numeric selection makes CType throw. The combo holds "0" to "7".
-        Dim input_to_monitor As Integer = CType(Me.cb_event_select_input.Text, Integer)
+        ' The combo holds "0" to "7"; with no input chosen, or text that is not a number, nothing
+        ' is set.
+        Dim input_to_monitor As Integer
+        If Not Integer.TryParse(Me.cb_event_select_input.Text, input_to_monitor) Then Exit Sub
         Dim select_edge As eInputChange
         Select Case cb_select_edge.Text
             Case "to on"
@@ -408,8 +411,8 @@ Partial Public Class main_form
             Exit Sub
         End If
 
-        'if previous event was present, disable it 
-        If Me.event_enabled_dig_input <> -1 Then
+        'if previous event was present on another input, disable it 
+        If Me.event_enabled_dig_input <> -1 And Me.event_enabled_dig_input <> input_to_monitor Then
             Controller.SetNotifyDigInput(0, event_enabled_dig_input, 0, True)
             Controller.SetHandlerDigInputNotifyChange(0, event_enabled_dig_input, eInputChange.any_change, Nothing)
         End If
@@ -495,6 +498,12 @@ Partial Public Class main_form
 
         'PS: i_timer_value is also available here
 
+        ' Handed on to the form's thread, which shows it.
+        If Me.InvokeRequired Then
+            Me.BeginInvoke(New TimerValueEvent(AddressOf HandleTimerValueEvent), i_timer_number, i_timer_value)
+            Exit Sub
+        End If
+
         Select Case i_timer_number
             Case 0
                 tb_cnt0_notify_time.Text = DateTime.Now.TimeOfDay.ToString
@@ -521,6 +530,11 @@ Partial Public Class main_form
 
         'PS: i_input_state and i_timestamp() also available
 
+        ' Handed on to the form's thread, which shows it.
+        If Me.InvokeRequired Then
+            Me.BeginInvoke(New InputChangeEvent(AddressOf HandleInputChangeEvent), i_bank_nr, i_input_nr, i_input_state, i_timestamp)
+            Exit Sub
+        End If
         tb_dig_in_event_cnt0.Text = i_timestamp(0).ToString
         tb_dig_in_event_cnt1.Text = i_timestamp(1).ToString
         tb_event_dig_in_time.Text = DateTime.Now.TimeOfDay.ToString
@@ -532,6 +546,11 @@ Partial Public Class main_form
         'this routine executes a separate thread. Keep in mind that playing with the GUI must be synchronised 
         'with the main thread. Only the ctrl_cnt has been equipped to run thread-safe in a multithreaded environment (cThreadsafeTextbox)
         If tb_diags Is Nothing Then Exit Sub
+        ' Handed on to the form's thread, which reads and trims the box.
+        If Me.InvokeRequired Then
+            Me.BeginInvoke(New DlHandleAddDiagsText(AddressOf HandleAddDiagText), i_text)
+            Exit Sub
+        End If
         tb_diags.AppendText(i_text)
         Dim length As Integer = tb_diags.Text.Length
         ' Trims only after appending. Once the text passes 2000 characters, only the last 1800 are
