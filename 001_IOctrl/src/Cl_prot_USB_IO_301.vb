@@ -15,19 +15,19 @@ Public Class Cl_prot_USB_IO_301
         ReDim io_ctrl_data.counter(nr_counters - 1)
         If nr_counters > 0 Then
             ' Counters 0 and 1 are 2 bytes wide, so their values travel as 4 hex digits.
-            io_ctrl_data.counter(0I).nr_bytes = 2I
+            io_ctrl_data.counter(0).nr_bytes = 2
         End If
         If nr_counters > 1 Then
-            io_ctrl_data.counter(1I).nr_bytes = 2I
+            io_ctrl_data.counter(1).nr_bytes = 2
         End If
         ReDim io_ctrl_data.event_timer_value(nr_counters - 1)
-        For counter As Integer = 0I To nr_counters - 1
+        For counter As Integer = 0 To nr_counters - 1
             io_ctrl_data.event_timer_value(counter).enabled = False
             io_ctrl_data.event_timer_value(counter).handler = Nothing
         Next
         ' There is one change slot per input bit, 8 bits per bank.
         ReDim io_ctrl_data.event_input_change(nr_dig_in_banks * 8 - 1)
-        For notify As Integer = 0I To nr_dig_in_banks * 8 - 1
+        For notify As Integer = 0 To nr_dig_in_banks * 8 - 1
             io_ctrl_data.event_input_change(notify).enabled = False
             io_ctrl_data.event_input_change(notify).handler = Nothing
         Next
@@ -39,10 +39,10 @@ Public Class Cl_prot_USB_IO_301
     ''' three pulse channels.
     ''' </summary>
     Public Overrides Sub getProperties(ByRef oProps As IO_Ctrl_properties)
-        oProps.nr_dig_in_banks = 0I
-        oProps.nr_dig_out_banks = 1I
-        oProps.nr_counters = 0I
-        oProps.nr_pulses = 3I
+        oProps.nr_dig_in_banks = 0
+        oProps.nr_dig_out_banks = 1
+        oProps.nr_counters = 0
+        oProps.nr_pulses = 3
     End Sub
     Public Overrides Function HandleMessage(ByVal i_msg As String) As Boolean
         Dim is_event As Boolean = False
@@ -54,7 +54,7 @@ Public Class Cl_prot_USB_IO_301
 
         ' A reply starting with character 255 is only logged, and parsing still goes on with
         ' the same text, so it usually ends up as an unknown response.
-        If i_msg.IndexOf(Chr(255I)) = 0 Then
+        If i_msg.IndexOf(Chr(255)) = 0 Then
             my_base.AddDiagText("found error! : " & i_msg & vbCrLf, Cl_IO_ctrl.enum_diags_level.standard)
         End If
         ' A leading "!" marks an unsolicited event. It is stripped before the keyword checks,
@@ -62,7 +62,7 @@ Public Class Cl_prot_USB_IO_301
         If i_msg.IndexOf("!") = 0 Then
             my_base.AddDiagText("is event" & vbCrLf, Cl_IO_ctrl.enum_diags_level.low)
             is_event = True
-            i_msg = i_msg.Substring(1I)
+            i_msg = i_msg.Substring(1)
             HandleTimeStamps(i_msg, counter_value, counter_range)
         End If
 
@@ -113,11 +113,11 @@ Public Class Cl_prot_USB_IO_301
         ElseIf i_msg.IndexOf("CT") = 0 Then
             ' The result is ignored, so every CT reply, even one HandleCounterMessage rejects,
             ' returns True here.
-            If HandleCounterMessage(i_msg.Substring("CT".Length), is_event) <> 0I Then
+            If HandleCounterMessage(i_msg.Substring("CT".Length), is_event) <> 0 Then
             End If
-        ElseIf i_msg.IndexOf("RS=") = 0I Then
+        ElseIf i_msg.IndexOf("RS=") = 0 Then
             io_ctrl_data.samples_per_second = CInt(Val(i_msg.Substring("RS=".Length)))
-        ElseIf i_msg.IndexOf("PULSE") = 0I Then
+        ElseIf i_msg.IndexOf("PULSE") = 0 Then
         Else
             ' PULSE replies fall through the branch above without changing any data. Only
             ' keywords not matched above reach this point.
@@ -130,13 +130,13 @@ Public Class Cl_prot_USB_IO_301
         Dim counter_nr As Integer
         ' The counter number is a single decimal digit; a non-digit gives 0 through Val. A
         ' number at or above nr_counters makes the array accesses below throw.
-        counter_nr = CInt(Val(i_msg.Substring(0I, 1I)))
-        i_msg = i_msg.Substring(1I)
-        If i_msg.IndexOf("=") = 0I Then
+        counter_nr = CInt(Val(i_msg.Substring(0, 1)))
+        i_msg = i_msg.Substring(1)
+        If i_msg.IndexOf("=") = 0 Then
             ' The counter array is locked only while the value is written. The handler below
             ' reads the value and runs outside the lock.
             SyncLock io_ctrl_data.counter
-                DecodeHexDataToInt(i_msg.Substring("=".Length), io_ctrl_data.counter(counter_nr).value, io_ctrl_data.counter(counter_nr).nr_bytes * 2I)
+                DecodeHexDataToInt(i_msg.Substring("=".Length), io_ctrl_data.counter(counter_nr).value, io_ctrl_data.counter(counter_nr).nr_bytes * 2)
             End SyncLock
             If i_is_event Then
                 If io_ctrl_data.event_timer_value(counter_nr).enabled Then
@@ -147,30 +147,30 @@ Public Class Cl_prot_USB_IO_301
                     End If
                 End If
             End If
-        ElseIf i_msg.IndexOf("NV=") = 0I Then
+        ElseIf i_msg.IndexOf("NV=") = 0 Then
             ' "D" means notification disabled. Any other text is taken as the hex threshold.
             If i_msg.Substring(Len("NV=")) = "D" Then
                 io_ctrl_data.counter(counter_nr).notify_value_enable = eNotifyValue.off
             Else
                 SyncLock io_ctrl_data.counter
-                    DecodeHexDataToInt(i_msg.Substring("NV=".Length), io_ctrl_data.counter(counter_nr).notify_value, io_ctrl_data.counter(counter_nr).nr_bytes * 2I)
+                    DecodeHexDataToInt(i_msg.Substring("NV=".Length), io_ctrl_data.counter(counter_nr).notify_value, io_ctrl_data.counter(counter_nr).nr_bytes * 2)
                     io_ctrl_data.counter(counter_nr).notify_value_enable = eNotifyValue.value
                 End SyncLock
             End If
-        ElseIf i_msg.IndexOf("NEDI=") = 0I Then
+        ElseIf i_msg.IndexOf("NEDI=") = 0 Then
             ' Only an exact "0" disables. Any other text, including empty, enables.
             If i_msg.Substring(Len("NEDI=")) = "0" Then
-                io_ctrl_data.counter(counter_nr).notify_dig_in_enable = 0I
+                io_ctrl_data.counter(counter_nr).notify_dig_in_enable = 0
             Else
-                io_ctrl_data.counter(counter_nr).notify_dig_in_enable = 1I
+                io_ctrl_data.counter(counter_nr).notify_dig_in_enable = 1
             End If
-        ElseIf i_msg.IndexOf("NP=") = 0I Then
+        ElseIf i_msg.IndexOf("NP=") = 0 Then
         Else
             my_base.AddDiagText("CT unknown response: " & i_msg & vbCrLf, Cl_IO_ctrl.enum_diags_level.standard)
             ' Returns 0 for an unknown CT reply and 1 for everything else.
-            Return 0I
+            Return 0
         End If
-        Return 1I
+        Return 1
     End Function
 
     '**************************************************************************************
@@ -181,12 +181,12 @@ Public Class Cl_prot_USB_IO_301
         Dim WaitItem As cl_base_prot_USB_IO.ClWaitItem = Nothing
 
         ' The pattern holds one '*' per reply character. One output bank gives "DO=**".
-        ClaimWaitHandle(WaitItem, "VER=" & New String("*"c, 5I))
+        ClaimWaitHandle(WaitItem, "VER=" & New String("*"c, 5))
         PostCommand("VER")
         If WaitReply(WaitItem) Then
-            send_success = 1I
+            send_success = 1
         Else
-            send_success = 0I
+            send_success = 0
         End If
         ' Release runs whether the wait succeeded or timed out.
         WaitItem.Release()
@@ -203,15 +203,15 @@ Public Class Cl_prot_USB_IO_301
         ' Both queries go out in one post, separated by CR. The single wait item holds both
         ' expected replies.
         Cmd &= "DOG" & vbCr
-        WaitItem.AddReplyText("DO=" & New String("*"c, 2I * nr_dig_out_banks))
+        WaitItem.AddReplyText("DO=" & New String("*"c, 2 * nr_dig_out_banks))
         Cmd &= "RS" & vbCr
-        WaitItem.AddReplyText("RS=" & New String("*"c, 5I))
+        WaitItem.AddReplyText("RS=" & New String("*"c, 5))
 
         PostCommand(Cmd)
         If WaitReply(WaitItem) Then
-            send_success = 1I
+            send_success = 1
         Else
-            send_success = 0I
+            send_success = 0
         End If
         WaitItem.Release()
 
@@ -222,12 +222,12 @@ Public Class Cl_prot_USB_IO_301
         Dim send_success As Integer
         Dim WaitItem As cl_base_prot_USB_IO.ClWaitItem = Nothing
 
-        ClaimWaitHandle(WaitItem, "DI=" & New String("*"c, 2I * nr_dig_in_banks))
+        ClaimWaitHandle(WaitItem, "DI=" & New String("*"c, 2 * nr_dig_in_banks))
         PostCommand("DIG")
         If WaitReply(WaitItem) Then
-            send_success = 1I
+            send_success = 1
         Else
-            send_success = 0I
+            send_success = 0
         End If
         WaitItem.Release()
 
@@ -241,9 +241,9 @@ Public Class Cl_prot_USB_IO_301
         ClaimWaitHandle(WaitItem, "DIN=" & FromByteArrayToHexString(io_ctrl_data.dig_input_notify, nr_dig_in_banks))
         PostCommand("DIN" & FromByteArrayToHexString(io_ctrl_data.dig_input_notify, nr_dig_in_banks))
         If WaitReply(WaitItem) Then
-            send_success = 1I
+            send_success = 1
         Else
-            send_success = 0I
+            send_success = 0
         End If
         WaitItem.Release()
 
@@ -254,12 +254,12 @@ Public Class Cl_prot_USB_IO_301
         Dim send_success As Integer
         Dim WaitItem As cl_base_prot_USB_IO.ClWaitItem = Nothing
 
-        ClaimWaitHandle(WaitItem, "DO=" & New String("*"c, 2I * nr_dig_out_banks))
+        ClaimWaitHandle(WaitItem, "DO=" & New String("*"c, 2 * nr_dig_out_banks))
         PostCommand("DOG")
         If WaitReply(WaitItem) Then
-            send_success = 1I
+            send_success = 1
         Else
-            send_success = 0I
+            send_success = 0
         End If
         WaitItem.Release()
 
@@ -273,9 +273,9 @@ Public Class Cl_prot_USB_IO_301
         ' DOA sets the outputs. The reply uses the same DO= form as a read.
         PostCommand("DOA" & FromByteArrayToHexString(io_ctrl_data.dig_output_bank, nr_dig_out_banks))
         If WaitReply(WaitItem) Then
-            send_success = 1I
+            send_success = 1
         Else
-            send_success = 0I
+            send_success = 0
         End If
         WaitItem.Release()
 
@@ -285,12 +285,12 @@ Public Class Cl_prot_USB_IO_301
         Dim send_success As Integer
         Dim WaitItem As cl_base_prot_USB_IO.ClWaitItem = Nothing
 
-        ClaimWaitHandle(WaitItem, "RS=" & New String("*"c, 5I))
+        ClaimWaitHandle(WaitItem, "RS=" & New String("*"c, 5))
         PostCommand("RS")
         If WaitReply(WaitItem) Then
-            send_success = 1I
+            send_success = 1
         Else
-            send_success = 0I
+            send_success = 0
         End If
         WaitItem.Release()
 
@@ -304,9 +304,9 @@ Public Class Cl_prot_USB_IO_301
         ClaimWaitHandle(WaitItem, "CT" & i_counter_nr.ToString() & "NEDI=" & io_ctrl_data.counter(i_counter_nr).notify_dig_in_enable.ToString())
         PostCommand("CT" & i_counter_nr.ToString() & "NEDI" & io_ctrl_data.counter(i_counter_nr).notify_dig_in_enable.ToString())
         If WaitReply(WaitItem) Then
-            send_success = 1I
+            send_success = 1
         Else
-            send_success = 0I
+            send_success = 0
         End If
         WaitItem.Release()
 
@@ -324,16 +324,16 @@ Public Class Cl_prot_USB_IO_301
                 WaitItem.AddReplyText("CT" & i_counter_nr.ToString() & "NV=D")
                 PostCommand("CT" & i_counter_nr.ToString() & "NVD")
             Case eNotifyValue.value
-                PostCommand("CT" & i_counter_nr.ToString() & "NV" & FromIntToHexString(io_ctrl_data.counter(i_counter_nr).notify_value, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2I))
-                WaitItem.AddReplyText("CT" & i_counter_nr.ToString() & "NV=" & FromIntToHexString(io_ctrl_data.counter(i_counter_nr).notify_value, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2I))
+                PostCommand("CT" & i_counter_nr.ToString() & "NV" & FromIntToHexString(io_ctrl_data.counter(i_counter_nr).notify_value, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2))
+                WaitItem.AddReplyText("CT" & i_counter_nr.ToString() & "NV=" & FromIntToHexString(io_ctrl_data.counter(i_counter_nr).notify_value, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2))
             Case eNotifyValue.delta
-                PostCommand("CT" & i_counter_nr.ToString() & "ND" & FromIntToHexString(io_ctrl_data.counter(i_counter_nr).notify_value, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2I))
-                WaitItem.AddReplyText("CT" & i_counter_nr.ToString() & "NV=" & New String("*"c, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2I))
+                PostCommand("CT" & i_counter_nr.ToString() & "ND" & FromIntToHexString(io_ctrl_data.counter(i_counter_nr).notify_value, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2))
+                WaitItem.AddReplyText("CT" & i_counter_nr.ToString() & "NV=" & New String("*"c, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2))
         End Select
         If WaitReply(WaitItem) Then
-            send_success = 1I
+            send_success = 1
         Else
-            send_success = 0I
+            send_success = 0
         End If
         WaitItem.Release()
 
@@ -343,12 +343,12 @@ Public Class Cl_prot_USB_IO_301
         Dim send_success As Integer
         Dim WaitItem As cl_base_prot_USB_IO.ClWaitItem = Nothing
 
-        ClaimWaitHandle(WaitItem, "CT" & i_counter_nr.ToString() & "=" & New String("*"c, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2I))
+        ClaimWaitHandle(WaitItem, "CT" & i_counter_nr.ToString() & "=" & New String("*"c, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2))
         PostCommand("CT" & i_counter_nr.ToString() & "G")
         If WaitReply(WaitItem) Then
-            send_success = 1I
+            send_success = 1
         Else
-            send_success = 0I
+            send_success = 0
         End If
         WaitItem.Release()
 
@@ -358,12 +358,12 @@ Public Class Cl_prot_USB_IO_301
         Dim send_success As Integer
         Dim WaitItem As cl_base_prot_USB_IO.ClWaitItem = Nothing
 
-        ClaimWaitHandle(WaitItem, "CT" & i_counter_nr.ToString() & "=" & New String("*"c, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2I))
-        PostCommand("CT" & i_counter_nr.ToString() & "A" & FromIntToHexString(io_ctrl_data.counter(i_counter_nr).value, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2I))
+        ClaimWaitHandle(WaitItem, "CT" & i_counter_nr.ToString() & "=" & New String("*"c, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2))
+        PostCommand("CT" & i_counter_nr.ToString() & "A" & FromIntToHexString(io_ctrl_data.counter(i_counter_nr).value, io_ctrl_data.counter(i_counter_nr).nr_bytes * 2))
         If WaitReply(WaitItem) Then
-            send_success = 1I
+            send_success = 1
         Else
-            send_success = 0I
+            send_success = 0
         End If
         WaitItem.Release()
 
@@ -381,22 +381,22 @@ Public Class Cl_prot_USB_IO_301
         CmdString = "PULSE" & i_pulse_nr.ToString() & "SB0O" & i_output_nr.ToString()
         ' Delay and length are 4 hex digits each, so at most 65535 ms. For a delay of 16 ms,
         ' rising edge and length 256 ms, the string is "D0010R0100F0000.".
-        VarsString &= "D" & FromIntToHexString(i_delay_ms, 4I)
+        VarsString &= "D" & FromIntToHexString(i_delay_ms, 4)
         ' A falling-edge pulse swaps the order, F then R. The second edge letter is always the
         ' opposite of the first.
-        If i_is_falling_edge = 0I Then
+        If i_is_falling_edge = 0 Then
             VarsString &= "R"
         Else
             VarsString &= "F"
         End If
-        VarsString &= FromIntToHexString(i_length_ms, 4I)
-        If i_is_falling_edge = 0I Then
+        VarsString &= FromIntToHexString(i_length_ms, 4)
+        If i_is_falling_edge = 0 Then
             VarsString &= "F"
         Else
             VarsString &= "R"
         End If
         ' A zero-length final segment followed by "." ends the pulse description.
-        VarsString &= FromIntToHexString(0I, 4I)
+        VarsString &= FromIntToHexString(0, 4)
         VarsString &= "."
         ' The readback puts "S=" where the command has "S". Everything after it must match the
         ' string that was sent.
@@ -406,9 +406,9 @@ Public Class Cl_prot_USB_IO_301
 
         PostCommand(CmdString & VarsString)
         If WaitReply(WaitItem) Then
-            send_success = 1I
+            send_success = 1
         Else
-            send_success = 0I
+            send_success = 0
         End If
         WaitItem.Release()
 
@@ -422,9 +422,9 @@ Public Class Cl_prot_USB_IO_301
         ClaimWaitHandle(WaitItem, "PULSE" & i_pulse_nr.ToString() & "=R")
         PostCommand("PULSE" & i_pulse_nr.ToString() & "R")
         If WaitReply(WaitItem) Then
-            send_success = 1I
+            send_success = 1
         Else
-            send_success = 0I
+            send_success = 0
         End If
         WaitItem.Release()
 
@@ -438,7 +438,7 @@ Public Class Cl_prot_USB_IO_301
         cmd_string = "CT" & i_counter_nr.ToString() & "NP"
         rb_string = "CT" & i_counter_nr.ToString() & "NP="
         ' Zero disables with "D". Any other value enables with "E" and the pulse number.
-        If i_enabled = 0I Then
+        If i_enabled = 0 Then
             cmd_string &= "D"
             rb_string &= "D"
         Else
@@ -449,9 +449,9 @@ Public Class Cl_prot_USB_IO_301
         ClaimWaitHandle(WaitItem, rb_string)
         PostCommand(cmd_string)
         If WaitReply(WaitItem) Then
-            send_success = 1I
+            send_success = 1
         Else
-            send_success = 0I
+            send_success = 0
         End If
         WaitItem.Release()
 
