@@ -60,7 +60,7 @@ Public Class Cl_prot_USB_IO_211
         ' One slot per counter; filled by HandleTimeStamps only when the message is an event,
         ' otherwise left at zero and False.
         Dim timeStamps(nr_counters - 1) As Integer
-        Dim isLowEntries(nr_counters - 1) As Boolean
+        Dim timeStampFound(nr_counters - 1) As Boolean
 
         'Is the message an error?
         If (i_msg.IndexOf(Chr(&HFF)) = 0) Then
@@ -74,7 +74,7 @@ Public Class Cl_prot_USB_IO_211
             ' The leading "!" is dropped so that event and plain replies share the prefix checks
             ' below.
             i_msg = i_msg.Substring(1)
-            HandleTimeStamps(i_msg, timeStamps, isLowEntries)
+            HandleTimeStamps(i_msg, timeStamps, timeStampFound)
         End If
 
 
@@ -113,7 +113,7 @@ Public Class Cl_prot_USB_IO_211
                 ' Input-change handlers run only for event messages whose hex decoded, so polled
                 ' "DI=" replies update the bank silently.
                 If (is_event) Then
-                    io_ctrl_data.HandlerDigInputChange(timeStamps, isLowEntries)
+                    io_ctrl_data.HandlerDigInputChange(timeStamps, timeStampFound)
                 End If
             Else
                 my_base.AddDiagText("error: expected: DI=" & New String("x"c, nr_dig_in_banks * 2) & ", got: " & i_msg & vbNewLine, Cl_IO_ctrl.enum_diags_level.standard)

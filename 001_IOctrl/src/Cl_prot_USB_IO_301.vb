@@ -48,8 +48,8 @@ Public Class Cl_prot_USB_IO_301
         Dim is_event As Boolean = False
         ' These arrays are empty when there are no counters; HandleTimeStamps fills them for
         ' events.
-        Dim counter_value(nr_counters - 1) As Integer
-        Dim counter_range(nr_counters - 1) As Boolean
+        Dim time_stamp(nr_counters - 1) As Integer
+        Dim time_stamp_found(nr_counters - 1) As Boolean
         Dim IntVal As Integer
 
         ' A reply starting with character 255 is only logged, and parsing still goes on with
@@ -63,7 +63,7 @@ Public Class Cl_prot_USB_IO_301
             my_base.AddDiagText("is event" & vbCrLf, Cl_IO_ctrl.enum_diags_level.low)
             is_event = True
             i_msg = i_msg.Substring(1)
-            HandleTimeStamps(i_msg, counter_value, counter_range)
+            HandleTimeStamps(i_msg, time_stamp, time_stamp_found)
         End If
 
         ' An empty message counts as handled. This includes a bare "!".
@@ -97,7 +97,7 @@ Public Class Cl_prot_USB_IO_301
                 If is_event Then
                     ' The change handler fires only when the hex decoded and the message was
                     ' an event. A plain DI= reply only updates the bank.
-                    io_ctrl_data.HandlerDigInputChange(counter_value, counter_range)
+                    io_ctrl_data.HandlerDigInputChange(time_stamp, time_stamp_found)
                 End If
             Else
                 my_base.AddDiagText("error: expected: " & "DI=" & New String("x"c, nr_dig_in_banks * 2) & ", got: " & i_msg & vbCrLf, Cl_IO_ctrl.enum_diags_level.standard)

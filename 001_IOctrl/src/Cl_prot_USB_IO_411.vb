@@ -66,8 +66,8 @@ Public Class Cl_prot_USB_IO_411 : Inherits cl_base_prot_USB_IO
     Public Overrides Function HandleMessage(ByVal i_msg As String) As Boolean
 
         Dim is_event As Boolean = False
-        Dim timer_values(nr_counters - 1) As Integer
-        Dim timer_overflow(nr_counters - 1) As Boolean
+        Dim time_stamp(nr_counters - 1) As Integer
+        Dim time_stamp_found(nr_counters - 1) As Boolean
         Dim obtained_reset_state As Integer
 
         ' A leading Chr(255) is only logged. The message still goes through the prefix checks
@@ -83,7 +83,7 @@ Public Class Cl_prot_USB_IO_411 : Inherits cl_base_prot_USB_IO
             ' the same branches as polled replies. Timestamps are read first so the DI branch
             ' can pass them on.
             i_msg = i_msg.Substring(1)
-            HandleTimeStamps(i_msg, timer_values, timer_overflow)
+            HandleTimeStamps(i_msg, time_stamp, time_stamp_found)
         End If
 
         ' An event holding only timestamps counts as handled.
@@ -128,7 +128,7 @@ Public Class Cl_prot_USB_IO_411 : Inherits cl_base_prot_USB_IO
             ' updates the bank silently.
             If (DecodeHexDataToByteArray(i_msg.Substring("DI=".Length), io_ctrl_data.dig_input_bank, nr_dig_in_banks)) Then
                 If (is_event) Then
-                    io_ctrl_data.HandlerDigInputChange(timer_values, timer_overflow)
+                    io_ctrl_data.HandlerDigInputChange(time_stamp, time_stamp_found)
                 End If
             Else
                 'invalid response from slave
