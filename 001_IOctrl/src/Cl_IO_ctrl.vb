@@ -107,8 +107,7 @@ Public Class Cl_IO_ctrl
 
 
     Public Function ListCompatibleDevices(ByRef o_serial_nr() As String) As Integer
-        Dim description As String = "403E1C2"
-        Return FTDI_direct.ListCompatibleDevices(description, o_serial_nr)
+        Return FTDI_direct.ListCompatibleDevices(M8_USB_ID.USB_IO, o_serial_nr)
     End Function
 
     Public Function Connect(ByRef i_usb_id As String) As Boolean

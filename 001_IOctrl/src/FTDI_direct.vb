@@ -472,7 +472,7 @@ Public Class FTDI_direct
         Dim ftHandleTemp As Integer
         Dim ID As Integer, Type As Integer, LocId As Integer
         Dim ret_status As FT_STATUS, serialString As StrSerialString, descriptionString As StrDescriptionString
-        Dim serial_number As String
+        Dim device_id As String
         Dim num_compatible_devices As Integer = 0
         Dim num_devices As Integer
         ret_status = FT_CreateDeviceInfoList(num_devices)
@@ -492,8 +492,8 @@ Public Class FTDI_direct
                 If (ret_status = FT_STATUS.FT_OK) Then
                     ' Hex gives uppercase digits without leading zeros, so i_USB_ID must use the
                     ' same form. For example, ID &H403E1C2 gives "403E1C2".
-                    serial_number = Hex(ID).ToString
-                    If (i_USB_ID = serial_number) Then
+                    device_id = Hex(ID)
+                    If (i_USB_ID = device_id) Then
                         o_serial_nr(num_compatible_devices) = serialString.text
                         num_compatible_devices += 1
                     End If
