@@ -121,9 +121,6 @@ Public Class Cl_IO_ctrl
         Dim b() As Byte = System.Text.Encoding.ASCII.GetBytes(i_usb_id)
         ftStatus = FT_OpenEx(b, FT_OPEN_BY_SERIAL_NUMBER, m_comm_handle)
         Dim opened As Boolean = (ftStatus = D2XX_mod.FT_STATUS.FT_OK)
-        If ftStatus = D2XX_mod.FT_STATUS.FT_OK Then
-
-        End If
 
         If ftStatus = D2XX_mod.FT_STATUS.FT_OK Then ftStatus = D2XX_mod.FT_Purge(m_comm_handle, D2XX_mod.FT_PURGE_RX Or D2XX_mod.FT_PURGE_TX)
         If ftStatus = D2XX_mod.FT_STATUS.FT_OK Then ftStatus = D2XX_mod.FT_SetTimeouts(m_comm_handle, 100, 100)
