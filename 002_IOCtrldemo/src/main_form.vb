@@ -47,10 +47,8 @@ Partial Public Class main_form
     End Sub
 
     Private Sub main_form_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' x_input is used as the 29 px row pitch of the status LEDs and x_output as their 11 px
-        ' left offset.
-        Dim x_input As Integer = 29
-        Dim x_output As Integer = 11
+        Dim status_led_pitch As Integer = 29
+        Dim status_led_left As Integer = 11
         Dim y_top_most As Integer = 22
 
         Dim ColorOkOff As Color = Color.DarkGreen
@@ -87,20 +85,20 @@ Partial Public Class main_form
         Dim y As Integer = 0
 
         ' Rows are at 22 + 29 * y, so power is at 22, connection at 51 and comms at 80.
-        led_power = PlaceVirtualLed(x_output, y_top_most + x_input * y, ColorOkOff, ColorOkOn)
+        led_power = PlaceVirtualLed(status_led_left, y_top_most + status_led_pitch * y, ColorOkOff, ColorOkOn)
         y += 1
-        led_connection = PlaceVirtualLed(x_output, y_top_most + x_input * y, ColorOkOff, ColorOkOn)
+        led_connection = PlaceVirtualLed(status_led_left, y_top_most + status_led_pitch * y, ColorOkOff, ColorOkOn)
         y += 1
-        led_comms = PlaceVirtualLed(x_output, y_top_most + x_input * y, ColorOkOff, ColorOkOn)
+        led_comms = PlaceVirtualLed(status_led_left, y_top_most + status_led_pitch * y, ColorOkOff, ColorOkOn)
         ' Adds a 10 px gap, so sys_ok is at 119, sys_error at 148 and plc_mode at 177.
         y_top_most += 10
 
         y += 1
-        led_sys_ok = PlaceVirtualLed(x_output, y_top_most + x_input * y, ColorOkOff, ColorOkOn)
+        led_sys_ok = PlaceVirtualLed(status_led_left, y_top_most + status_led_pitch * y, ColorOkOff, ColorOkOn)
         y += 1
-        led_sys_error = PlaceVirtualLed(x_output, y_top_most + x_input * y, ColorErrorOff, ColorErrorOn)
+        led_sys_error = PlaceVirtualLed(status_led_left, y_top_most + status_led_pitch * y, ColorErrorOff, ColorErrorOn)
         y += 1
-        led_plc_mode = PlaceVirtualLed(x_output, y_top_most + x_input * y, ColorPlcOff, ColorPlcOn)
+        led_plc_mode = PlaceVirtualLed(status_led_left, y_top_most + status_led_pitch * y, ColorPlcOff, ColorPlcOn)
 
         Pic_USB_IO.Controls.Add(led_power)
         Pic_USB_IO.Controls.Add(led_connection)
@@ -148,15 +146,15 @@ Partial Public Class main_form
     ''' Creates the LED but does not add it to any container; the caller must add it to Pic_USB_IO.
     ''' </summary>
     Function PlaceVirtualLed(ByVal fromleft As Integer, ByVal fromtop As Integer, ByVal off_color As Color, ByVal on_color As Color) As cl_virtual_led
-        Dim ledOutput0 As New cl_virtual_led
-        ledOutput0.Location = New System.Drawing.Point(fromleft, fromtop)
-        ledOutput0.Size = New System.Drawing.Size(VIRT_LED_WIDTH, VIRT_LED_HEIGHT)
-        ledOutput0.off_color = off_color
-        ledOutput0.on_color = on_color
+        Dim led As New cl_virtual_led
+        led.Location = New System.Drawing.Point(fromleft, fromtop)
+        led.Size = New System.Drawing.Size(VIRT_LED_WIDTH, VIRT_LED_HEIGHT)
+        led.off_color = off_color
+        led.on_color = on_color
         ' Every LED gets this click handler, including inputs and status LEDs.
         ' HandleClickBtnOutput acts only on output LEDs whose clicked flag is set.
-        AddHandler ledOutput0.Click, AddressOf Me.HandleClickBtnOutput
-        Return ledOutput0
+        AddHandler led.Click, AddressOf Me.HandleClickBtnOutput
+        Return led
     End Function
 
     ''' <summary>
