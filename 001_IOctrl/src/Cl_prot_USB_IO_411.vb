@@ -498,35 +498,35 @@ Public Class Cl_prot_USB_IO_411 : Inherits cl_base_prot_USB_IO
     Public Overrides Function SendCommand_SetPulseSettings(ByVal i_pulse_nr As Integer, ByVal i_output_bank As Integer, ByVal i_output_nr As Integer, ByVal i_is_falling_edge As Integer, ByVal i_delay_ms As Integer, ByVal i_length_ms As Integer) As Integer
 
         Dim postcmd As String
-        Dim reply As String = ""
+        Dim pulse_timing As String = ""
 
         ' The command text is "PULSE<n>SB0O<output>" followed by the timing string. The bank
         ' is always 0.
         postcmd = "PULSE" & i_pulse_nr.ToString & "SB0O" & i_output_nr.ToString
 
         'make string of delay + edge + length + edge
-        reply = reply & "D" & FromIntToHexString(i_delay_ms, 4)
+        pulse_timing = pulse_timing & "D" & FromIntToHexString(i_delay_ms, 4)
         If (i_is_falling_edge = 0) Then
-            reply = reply & "R"
+            pulse_timing = pulse_timing & "R"
         Else
-            reply = reply & "F"
+            pulse_timing = pulse_timing & "F"
         End If
-        reply = reply & (FromIntToHexString(i_length_ms, 4))
+        pulse_timing = pulse_timing & (FromIntToHexString(i_length_ms, 4))
         If (i_is_falling_edge = 0) Then
-            reply = reply & "F"
+            pulse_timing = pulse_timing & "F"
         Else
-            reply = reply & "R"
+            pulse_timing = pulse_timing & "R"
         End If
-        reply = reply & (FromIntToHexString(0, 4))
+        pulse_timing = pulse_timing & (FromIntToHexString(0, 4))
 
-        reply = reply & "."
+        pulse_timing = pulse_timing & "."
 
 
         Dim iWaitItem As ClWaitItem = Nothing
         ' The reply matches the command except for "=" after S.
-        ClaimWaitHandle(iWaitItem, "PULSE" & i_pulse_nr.ToString & "S=B0O" & i_output_nr.ToString & reply)
+        ClaimWaitHandle(iWaitItem, "PULSE" & i_pulse_nr.ToString & "S=B0O" & i_output_nr.ToString & pulse_timing)
 
-        PostCommand(postcmd & reply)
+        PostCommand(postcmd & pulse_timing)
 
         If WaitReply(iWaitItem) Then
             SendCommand_SetPulseSettings = 1
