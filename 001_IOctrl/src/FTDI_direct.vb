@@ -517,13 +517,13 @@ Public Class FTDI_direct
     Public Sub ClearInputBuffer()
         ' Returns silently when no device is open.
         If (ft_handle = -1) Then Return
-        Dim st As FT_STATUS = FT_Purge(ft_handle, 1)
+        Dim st As FT_STATUS = FT_Purge(ft_handle, FT_PURGE_RX)
     End Sub
 
     ' Xóa serial class output buffer
     Public Sub ClearOutputBuffer()
         If (ft_handle = -1) Then Return
-        Dim st As FT_STATUS = FT_Purge(ft_handle, 2)
+        Dim st As FT_STATUS = FT_Purge(ft_handle, FT_PURGE_TX)
     End Sub
 
     ' Description: Close the connection to a USB-IO module and free IO_Ctrl object
@@ -536,8 +536,8 @@ Public Class FTDI_direct
 
     ' Mở kết nối tới thiết bị và thiết lập các đối số
     Public Sub Open()
-        Dim lpFT_DEVICE_CHARDeviceString() As Byte = New Byte(50) {} 'char*
-        ' The serial is sent to the driver as ASCII bytes, and flag 1 opens the device by serial
+        Dim lpFT_DEVICE_CHARDeviceString() As Byte 'char*
+        ' The serial is sent to the driver as ASCII bytes, and the device is opened by serial
         ' number.
         lpFT_DEVICE_CHARDeviceString = System.Text.Encoding.ASCII.GetBytes(miSerial)
         Dim ft_status As FT_STATUS
@@ -547,16 +547,16 @@ Public Class FTDI_direct
                 "use Port property to set it before invoking InitPort")
 
 
-        ft_status = FT_OpenEx(lpFT_DEVICE_CHARDeviceString, 1, ft_handle)
+        ft_status = FT_OpenEx(lpFT_DEVICE_CHARDeviceString, FT_OPEN_BY_SERIAL_NUMBER, ft_handle)
         If ft_status = FT_STATUS.FT_OK Then
             ' Only the FT_OpenEx result is kept in ft_status. The setup calls below do not update
             ' it, so the exception at the end is raised only when opening fails.
             FT_ResetDevice(ft_handle)
         End If
         If ft_status = FT_STATUS.FT_OK Then
-            ' Mask 3 combines 1 and 2, the masks ClearInputBuffer and ClearOutputBuffer use, so
-            ' both directions are purged after the reset.
-            FT_Purge(ft_handle, 3)
+            ' Both directions are purged after the reset, as ClearInputBuffer and ClearOutputBuffer
+            ' do one each.
+            FT_Purge(ft_handle, FT_PURGE_RX Or FT_PURGE_TX)
         End If
 
         If ft_status = FT_STATUS.FT_OK Then
